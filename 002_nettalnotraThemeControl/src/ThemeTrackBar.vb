@@ -208,8 +208,8 @@ Public Class ThemeTrackBar
                         If Me.Orientation <> Windows.Forms.Orientation.Horizontal Then
                             partsStyle = ThemeXP.UxThemeTRACKBARParts.TKP_TRACKVERT
                         End If
-                        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.VSCLASS_TRACKBAR, _
-                                                    partsStyle, ThemeXP.UxThemeTHUMBStates.TUS_NORMAL, g, rect)
+                        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, _
+                                                    partsStyle, ThemeXP.UxThemeTHUMBStates.TUS_NORMAL, g, rect, New Rectangle)
                         Erase_Item = True
 
                     ElseIf nmcd.dwItemSpec.Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_THUMB)) = True Then
@@ -235,8 +235,8 @@ Public Class ThemeTrackBar
                             End If
                         End If
 
-                        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.VSCLASS_TRACKBAR, _
-                                                    getThumbPartsStyle(), styleState, g, rect)
+                        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, _
+                                                    getThumbPartsStyle(), styleState, g, rect, New Rectangle)
                         ' Recording the drawn state lets the mouse handlers skip redrawing
                         ' when nothing has changed.
                         stateLast = styleState
@@ -292,8 +292,8 @@ Public Class ThemeTrackBar
             If stateLast <> styleState Then
                 If myThemePaint.ThemeSupported = True Then
                     Dim g As Graphics = Me.CreateGraphics
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.VSCLASS_TRACKBAR, _
-                                                getThumbPartsStyle(), styleState, g, rectThumb)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, _
+                                                getThumbPartsStyle(), styleState, g, rectThumb, New Rectangle)
                     g.Dispose()
                 End If
                 stateLast = styleState
@@ -346,8 +346,8 @@ Public Class ThemeTrackBar
             If stateLast <> styleState Then
                 If myThemePaint.ThemeSupported = True Then
                     Dim g As Graphics = Me.CreateGraphics
-                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.VSCLASS_TRACKBAR, _
-                                                getThumbPartsStyle(), styleState, g, rectThumb)
+                    myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.TrackBar, _
+                                                getThumbPartsStyle(), styleState, g, rectThumb, New Rectangle)
                     g.Dispose()
                 End If
                 stateLast = styleState

@@ -399,6 +399,20 @@ Public NotInheritable Class ThemeXP
         CBXS_DISABLED = 4
     End Enum
 
+    '/ <summary>
+    '/ CP_DROPDOWNBUTTONRIGHT part
+    '/ </summary>
+    Public Enum UxCPDROPDOWNBUTTONStates
+        CP_DROPDOWNBUTTONRIGHT = 6
+    End Enum
+
+    '/ <summary>
+    '/ CP_BORDER part
+    '/ </summary>
+    Public Enum UxCPBORDERStates
+        CP_BORDERNOSCROLL = 4
+    End Enum
+
 #End Region
 
 #Region "CLASS_EDIT"
