@@ -345,7 +345,7 @@ Public Class PageSearch
         optHighLight.SaveSetting()
     End Sub
 
-    Private Sub myInternetExplorer_DocumentComplete(ByVal pDisp As Object, ByRef URL As Object)
+    Private Sub myInternetExplorer_DocumentComplete(ByVal pDisp As Object, ByRef URL As Object) Handles myInternetExplorer.DocumentComplete
         '再構成されたページを検索
         intFind = 0
         ExecuteSearch(False, True, True)
