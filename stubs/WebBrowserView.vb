@@ -21,7 +21,12 @@ Namespace SHDocVw
         Public Sub New()
             Me.AutoScroll = True
             Me.BackColor = SystemColors.Window
-            Me.SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.UserPaint, True)
+            Me.SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.UserPaint Or ControlStyles.Selectable, True)
+        End Sub
+
+        Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+            Me.Focus()
+            MyBase.OnMouseDown(e)
         End Sub
 
         ''' <summary>The browser whose page is shown.</summary>
@@ -120,7 +125,7 @@ Namespace SHDocVw
             For i As Integer = 0 To myLines.Count - 1
                 Dim line As ViewLine = myLines(i)
                 Dim y As Integer = i * LineHeight + 4 + AutoScrollPosition.Y
-                Dim foreColor As Color = If(line.Document Is Nothing, SystemColors.GrayText, ForeColor)
+                Dim lineColor As Color = If(line.Document Is Nothing, SystemColors.GrayText, Me.ForeColor)
                 If Not line.Document Is Nothing Then
                     For Each mark As mshtml.TextMark In line.Document.Marks
                         FillRange(g, line, y, mark.Start, mark.Length, mark.BackColor)
@@ -130,7 +135,7 @@ Namespace SHDocVw
                         FillRange(g, line, y, doc.SelectionStart, doc.SelectionLength, Color.FromArgb(96, SystemColors.Highlight))
                     End If
                 End If
-                TextRenderer.DrawText(g, line.Text, Font, New Point(4 + AutoScrollPosition.X, y + 1), foreColor, TEXT_FLAGS)
+                TextRenderer.DrawText(g, line.Text, Font, New Point(4 + AutoScrollPosition.X, y + 1), lineColor, TEXT_FLAGS)
             Next
         End Sub
 
