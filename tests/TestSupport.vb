@@ -27,13 +27,16 @@ Friend Module TestSupport
     End Function
 
     ''' <summary>
-    ''' フィールドの値を読みます（基底クラスの Private も含む）。
+    ''' フィールド（WithEvents ならそのプロパティ）の値を読みます（基底クラスの Private も含む）。
     ''' </summary>
     Public Function GetField(ByVal target As Object, ByVal strName As String) As Object
+        Dim flags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly
         Dim myType As Type = target.GetType()
         Do
-            Dim field As FieldInfo = myType.GetField(strName, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+            Dim field As FieldInfo = myType.GetField(strName, flags)
             If Not field Is Nothing Then Return field.GetValue(target)
+            Dim prop As PropertyInfo = myType.GetProperty(strName, flags)
+            If Not prop Is Nothing Then Return prop.GetValue(target, Nothing)
             myType = myType.BaseType
         Loop Until myType Is Nothing
         Throw New MissingFieldException(strName)

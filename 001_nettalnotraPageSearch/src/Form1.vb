@@ -81,6 +81,17 @@ Public Class KeyOperatedComboBox
 
 #End Region
 
+	''' <summary>
+	''' Mono の ComboBox は自身の KeyDown ハンドラーでも上下キーの選択を動かします。OperateKeyDown は
+	''' 自分で動かしてから KeyDown を起こすので、そのハンドラーは外します（Windows にはありません）。
+	''' </summary>
+	Public Sub New()
+		Dim monoKeyDown As [Delegate] = [Delegate].CreateDelegate(GetType(KeyEventHandler), Me, "OnKeyDownCB", False, False)
+		If Not monoKeyDown Is Nothing Then
+			RemoveHandler Me.KeyDown, CType(monoKeyDown, KeyEventHandler)
+		End If
+	End Sub
+
 	Private intX As Integer
 	Private blnMouse As Boolean = False
 	Private blnLeft As Boolean = False
