@@ -57,7 +57,7 @@ Partial Class OptionForm
 		'
 		Me.lblVersion.Location = New System.Drawing.Point(56, 12)
 		Me.lblVersion.Name = "lblVersion"
-		Me.lblVersion.Size = New System.Drawing.Size(296, 16)
+		Me.lblVersion.Size = New System.Drawing.Size(336, 16)
 		Me.lblVersion.TabIndex = 1
 		Me.lblVersion.Text = "PageSearch (このページの検索) Version 1.0"
 		'
@@ -65,14 +65,14 @@ Partial Class OptionForm
 		'
 		Me.lblCopyright.Location = New System.Drawing.Point(56, 32)
 		Me.lblCopyright.Name = "lblCopyright"
-		Me.lblCopyright.Size = New System.Drawing.Size(296, 16)
+		Me.lblCopyright.Size = New System.Drawing.Size(336, 16)
 		Me.lblCopyright.TabIndex = 2
 		'
 		'lnklblHomepage
 		'
 		Me.lnklblHomepage.Location = New System.Drawing.Point(56, 52)
 		Me.lnklblHomepage.Name = "lnklblHomepage"
-		Me.lnklblHomepage.Size = New System.Drawing.Size(296, 16)
+		Me.lnklblHomepage.Size = New System.Drawing.Size(336, 16)
 		Me.lnklblHomepage.TabIndex = 3
 		Me.lnklblHomepage.TabStop = True
 		Me.lnklblHomepage.Text = "http://help.example/PageSearch/"
@@ -81,7 +81,7 @@ Partial Class OptionForm
 		'
 		Me.ThemeLabel1.Location = New System.Drawing.Point(12, 80)
 		Me.ThemeLabel1.Name = "ThemeLabel1"
-		Me.ThemeLabel1.Size = New System.Drawing.Size(340, 16)
+		Me.ThemeLabel1.Size = New System.Drawing.Size(380, 16)
 		Me.ThemeLabel1.TabIndex = 4
 		Me.ThemeLabel1.Text = "表示中のページからキーワードを検索するツールバーです。"
 		'
@@ -91,7 +91,7 @@ Partial Class OptionForm
 		Me.ThemeGroupBox1.Controls.Add(Me.chkControlF)
 		Me.ThemeGroupBox1.Location = New System.Drawing.Point(12, 104)
 		Me.ThemeGroupBox1.Name = "ThemeGroupBox1"
-		Me.ThemeGroupBox1.Size = New System.Drawing.Size(340, 72)
+		Me.ThemeGroupBox1.Size = New System.Drawing.Size(380, 72)
 		Me.ThemeGroupBox1.TabIndex = 5
 		Me.ThemeGroupBox1.TabStop = False
 		Me.ThemeGroupBox1.Text = "ショートカットキー"
@@ -100,7 +100,7 @@ Partial Class OptionForm
 		'
 		Me.ThemeLabel2.Location = New System.Drawing.Point(12, 20)
 		Me.ThemeLabel2.Name = "ThemeLabel2"
-		Me.ThemeLabel2.Size = New System.Drawing.Size(316, 16)
+		Me.ThemeLabel2.Size = New System.Drawing.Size(356, 16)
 		Me.ThemeLabel2.TabIndex = 0
 		Me.ThemeLabel2.Text = "Ctrl+Shift+F でツールバーを表示・非表示します。"
 		'
@@ -108,13 +108,13 @@ Partial Class OptionForm
 		'
 		Me.chkControlF.Location = New System.Drawing.Point(12, 42)
 		Me.chkControlF.Name = "chkControlF"
-		Me.chkControlF.Size = New System.Drawing.Size(316, 20)
+		Me.chkControlF.Size = New System.Drawing.Size(356, 20)
 		Me.chkControlF.TabIndex = 1
 		Me.chkControlF.Text = "Ctrl+F でもツールバーを表示・非表示する(&F)"
 		'
 		'btnOK
 		'
-		Me.btnOK.Location = New System.Drawing.Point(196, 188)
+		Me.btnOK.Location = New System.Drawing.Point(236, 188)
 		Me.btnOK.Name = "btnOK"
 		Me.btnOK.Size = New System.Drawing.Size(75, 23)
 		Me.btnOK.TabIndex = 6
@@ -123,7 +123,7 @@ Partial Class OptionForm
 		'btnCancel
 		'
 		Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
-		Me.btnCancel.Location = New System.Drawing.Point(277, 188)
+		Me.btnCancel.Location = New System.Drawing.Point(317, 188)
 		Me.btnCancel.Name = "btnCancel"
 		Me.btnCancel.Size = New System.Drawing.Size(75, 23)
 		Me.btnCancel.TabIndex = 7
@@ -133,7 +133,7 @@ Partial Class OptionForm
 		'
 		Me.AcceptButton = Me.btnOK
 		Me.CancelButton = Me.btnCancel
-		Me.ClientSize = New System.Drawing.Size(364, 223)
+		Me.ClientSize = New System.Drawing.Size(404, 223)
 		Me.Controls.Add(Me.PictureBox1)
 		Me.Controls.Add(Me.lblVersion)
 		Me.Controls.Add(Me.lblCopyright)
