@@ -85,13 +85,18 @@ Namespace SHDocVw
             End Get
         End Property
 
+        ''' <summary>The top of a line, before scrolling.</summary>
+        Private Function LineTop(ByVal intLine As Integer) As Integer
+            Return intLine * LineHeight + 4
+        End Function
+
         ''' <summary>Scrolls to the line that holds the document's scroll position, then repaints.</summary>
         Private Sub Document_Changed(ByVal sender As Object, ByVal e As EventArgs)
             Dim doc As mshtml.HTMLDocument = CType(sender, mshtml.HTMLDocument)
             For i As Integer = 0 To myLines.Count - 1
                 Dim line As ViewLine = myLines(i)
                 If line.Document Is doc AndAlso line.Start <= doc.ScrollPosition AndAlso doc.ScrollPosition <= line.Start + line.Text.Length Then
-                    Dim intTop As Integer = i * LineHeight + 4
+                    Dim intTop As Integer = LineTop(i)
                     If intTop < -AutoScrollPosition.Y OrElse intTop + LineHeight > -AutoScrollPosition.Y + ClientSize.Height Then
                         AutoScrollPosition = New Point(-AutoScrollPosition.X, Math.Max(0, intTop - ClientSize.Height \ 2))
                     End If
@@ -124,7 +129,7 @@ Namespace SHDocVw
             Dim g As Graphics = e.Graphics
             For i As Integer = 0 To myLines.Count - 1
                 Dim line As ViewLine = myLines(i)
-                Dim y As Integer = i * LineHeight + 4 + AutoScrollPosition.Y
+                Dim y As Integer = LineTop(i) + AutoScrollPosition.Y
                 Dim lineColor As Color = If(line.Document Is Nothing, SystemColors.GrayText, Me.ForeColor)
                 If Not line.Document Is Nothing Then
                     For Each mark As mshtml.TextMark In line.Document.Marks

@@ -63,7 +63,7 @@ Namespace mshtml
         ''' domain, which can't be reached here and gives an empty page.
         ''' </summary>
         Public Shared Function Load(ByVal strURL As String) As HTMLDocument
-            If Regex.IsMatch(strURL, "^https?://", RegexOptions.IgnoreCase) Then
+            If IsOtherDomain(strURL) Then
                 Return New HTMLDocument(strURL, "")
             End If
             Dim strPath As String = strURL
@@ -75,7 +75,7 @@ Namespace mshtml
             Dim doc As New HTMLDocument(strPath, HtmlToText(strHtml))
             For Each m As Match In Regex.Matches(strHtml, "<i?frame\b[^>]*\bsrc\s*=\s*[""']?([^""'\s>]+)", RegexOptions.IgnoreCase)
                 Dim strSrc As String = m.Groups(1).Value
-                If Regex.IsMatch(strSrc, "^https?://", RegexOptions.IgnoreCase) Then
+                If IsOtherDomain(strSrc) Then
                     doc.myFrames.Add(New HTMLWindow2Class(strSrc, Nothing))
                 Else
                     Dim strFrame As String = Path.Combine(Path.GetDirectoryName(strPath), strSrc)
@@ -83,6 +83,11 @@ Namespace mshtml
                 End If
             Next
             Return doc
+        End Function
+
+        ''' <summary>An http(s) address: another domain, which can't be reached here.</summary>
+        Private Shared Function IsOtherDomain(ByVal strURL As String) As Boolean
+            Return Regex.IsMatch(strURL, "^https?://", RegexOptions.IgnoreCase)
         End Function
 
         ''' <summary>

@@ -87,7 +87,7 @@ Public Class BrowserWindow
         msg.hwnd = m.HWnd
         msg.message = m.Msg
         msg.wParam = m.WParam.ToInt32()
-        msg.lParam = CInt(m.LParam.ToInt64() And &H7FFFFFFF)
+        msg.lParam = m.LParam.ToInt32()
         Return CType(myBar, IInputObject).TranslateAcceleratorIO(msg) = S_OK
     End Function
 
