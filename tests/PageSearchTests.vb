@@ -401,11 +401,13 @@ Public Class PageSearchTests
 
         ' オプションのダイアログが開いたら、中身を確かめてキャンセルで閉じる
         Dim dialog As OptionForm = Nothing
+        Dim intControls As Integer = 0
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, Sub()
                                    dialog = Application.OpenForms.OfType(Of OptionForm)().FirstOrDefault()
                                    If Not dialog Is Nothing AndAlso dialog.Visible Then
                                        timer.Stop()
+                                       intControls = dialog.Controls.Count + Control(Of GroupBox)(dialog, "ThemeGroupBox1").Controls.Count
                                        Control(Of Button)(dialog, "btnCancel").PerformClick()
                                    End If
                                End Sub
@@ -414,7 +416,7 @@ Public Class PageSearchTests
         Assert.IsNotNull(dialog)
         Assert.AreEqual(DialogResult.Cancel, dialog.DialogResult)
         StringAssert.StartsWith("Copyright", Control(Of Label)(dialog, "lblCopyright").Text)
-        Assert.AreEqual(10, dialog.Controls.Count + Control(Of GroupBox)(dialog, "ThemeGroupBox1").Controls.Count)
+        Assert.AreEqual(10, intControls)
 
         Control(Of MenuItem)(bar, "menuitemClose").PerformClick()
         Assert.IsFalse(bar.Visible)

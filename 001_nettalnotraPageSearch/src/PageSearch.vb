@@ -389,7 +389,7 @@ Public Class PageSearch
     ''' Linear scan of all bars. Returns Nothing if no bar was attached on this thread.
     ''' </summary>
     Public Shared Function GetBarFromThreadID(ByVal threadID As Integer) As PageSearch
-        For Each bar As PageSearch In bars.Values
+        For Each bar As PageSearch In GetBars()
             If bar.threadID = threadID Then
                 Return bar
             End If
@@ -397,6 +397,16 @@ Public Class PageSearch
         Return Nothing
     End Function
 
+
+    ''' <summary>
+    ''' The bars are copied under the table's lock, so a bar attached or detached on another thread
+    ''' does not break an enumeration.
+    ''' </summary>
+    Protected Shared Function GetBars() As ArrayList
+        SyncLock bars.SyncRoot
+            Return New ArrayList(bars.Values)
+        End SyncLock
+    End Function
 
     <CLSCompliant(False)> _
     Public Shared Function GetBarFromExplorer(ByVal explorer As SHDocVw.WebBrowserClass) As PageSearch
@@ -420,7 +430,7 @@ Public Class PageSearch
             ' so it cannot loop.
             If show Then
                 '表示させる場合、他をすべて隠す
-                For Each otherbar As PageSearch In bars.Values
+                For Each otherbar As PageSearch In GetBars()
                     '一旦、隠す
                     If otherbar.Visible Then
                         If Not otherbar Is bar Then
@@ -467,6 +477,7 @@ Public Class PageSearch
     Private Sub menuitemOption_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuitemOption.Click
         Dim frmOption As New OptionForm
         frmOption.ShowDialog()
+        frmOption.Dispose()
     End Sub
 
     Private Sub menuitemClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuitemClose.Click

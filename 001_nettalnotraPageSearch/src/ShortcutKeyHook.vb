@@ -117,6 +117,7 @@ Public Class ShortcutKeyHook
         regKey = Registry.LocalMachine.CreateSubKey _
             ("SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer" & _
              "\Browser Helper Objects\" & guid)
+        regKey.Close()
 
     End Sub
 
@@ -135,6 +136,7 @@ Public Class ShortcutKeyHook
 
         ' Passing False means no error is raised if the key is already gone.
         regKey.DeleteSubKey(guid, False)
+        regKey.Close()
 
     End Sub
 
