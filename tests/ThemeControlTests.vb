@@ -1,4 +1,5 @@
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' ThemeControl: ここ (Mono) には visual style がないため、各コントロールはクラシック表示で描画します。
@@ -78,6 +79,36 @@ Public Class ThemeControlTests
         Assert.AreEqual("項目 2", list.SelectedItem)
         track.Value = 5
         Assert.AreEqual(5, track.Value)
+
+        ' ImageList があり ImageIndex が既定 (-1) のままでも描画できる
+        Dim images As New ImageList
+        images.Images.Add(New Bitmap(8, 8))
+        For Each ctl As ButtonBase In New ButtonBase() {button, check, radio}
+            ctl.ImageList = images
+            Assert.DoesNotThrow(Sub() PaintControl(ctl), ctl.GetType().Name)
+        Next
+        label.ImageList = images
+        Assert.DoesNotThrow(Sub() PaintControl(label))
+    End Sub
+
+    ' JOBS 16: カスタム描画の通知 (NMCUSTOMDRAW) はネイティブの並びで読む（64 ビットでも）
+    <Test()> _
+    Public Sub CustomDrawNotificationIsReadInTheNativeLayout()
+        For Each ctl As Control In New Control() {New ThemeTrackBar, New ThemeToolBar}
+            ' NMHDR (hwndFrom, idFrom, code = NM_CUSTOMDRAW) に続く dwDrawStage = CDDS_PREPAINT
+            Dim buffer(255) As Byte
+            Dim pin As GCHandle = GCHandle.Alloc(buffer, GCHandleType.Pinned)
+            Dim ptr As IntPtr = pin.AddrOfPinnedObject()
+            Marshal.WriteIntPtr(ptr, ctl.Handle)
+            Marshal.WriteInt32(ptr, 2 * IntPtr.Size, -12)
+            Marshal.WriteInt32(ptr, 3 * IntPtr.Size, 1)
+            Dim args() As Object = {Message.Create(ctl.Handle, &H204E, IntPtr.Zero, ptr)}
+            CallProtected(ctl, "CustomDraw", args)
+            pin.Free()
+            ' CDRF_NOTIFYITEMDRAW
+            Assert.AreEqual(New IntPtr(&H20), CType(args(0), Message).Result, ctl.GetType().Name)
+            ctl.Dispose()
+        Next
     End Sub
 
     ' JOBS 17: ThemeControlPaint の描画呼び出しと ThemeChanged
@@ -204,12 +235,19 @@ Public Class ThemeControlTests
         Assert.AreNotEqual(unchecked, checkedImage)
         Assert.AreNotEqual(checkedImage, mixed)
         Assert.AreNotEqual(unchecked, mixed)
+        ' 無効のチェックは有効のチェックと違う絵
+        check.CheckState = CheckState.Checked
+        check.Enabled = False
+        Assert.AreNotEqual(checkedImage, Images(PaintControl(check)))
 
         myForm.Controls.Clear()
         Dim radio As ThemeRadioButton = Place(New ThemeRadioButton, 20, 20)
         Dim off As String = Images(PaintControl(radio))
         radio.Checked = True
-        Assert.AreNotEqual(off, Images(PaintControl(radio)))
+        Dim checkedRadio As String = Images(PaintControl(radio))
+        Assert.AreNotEqual(off, checkedRadio)
+        radio.Enabled = False
+        Assert.AreNotEqual(checkedRadio, Images(PaintControl(radio)))
     End Sub
 
     ''' <summary>

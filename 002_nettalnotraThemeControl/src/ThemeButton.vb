@@ -155,12 +155,12 @@ Public Class ThemeButton
         ' Image takes precedence over ImageList.
         If (Not Me.Image Is Nothing) Then
             objImage = Me.Image
-        ElseIf (Not Me.ImageList Is Nothing) Then
+        ElseIf (Not Me.ImageList Is Nothing) AndAlso Me.ImageIndex >= 0 Then
             objImage = Me.ImageList.Images(Me.ImageIndex)
         End If
         ' DrawButton gets the full bounds, so the clip keeps its drawing inside the invalidated
         ' area.
-        pevent.Graphics.Clip = New Region(pevent.ClipRectangle)
+        pevent.Graphics.SetClip(pevent.ClipRectangle)
         myThemePaint.DrawButton( _
           pevent.Graphics, _
           New Rectangle(0, 0, Width, Height), _

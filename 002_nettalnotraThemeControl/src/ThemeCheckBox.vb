@@ -148,7 +148,7 @@ Public Class ThemeCheckBox
         ' Image takes precedence over ImageList.
         If (Not Me.Image Is Nothing) Then
             objImage = Me.Image
-        ElseIf (Not Me.ImageList Is Nothing) Then
+        ElseIf (Not Me.ImageList Is Nothing) AndAlso Me.ImageIndex >= 0 Then
             objImage = Me.ImageList.Images(Me.ImageIndex)
         End If
         myThemePaint.DrawCheckBox( _

@@ -13,6 +13,7 @@ Public Class ThemeComboBox
     Private WithEvents myThemePaint As New ThemeControlPaint()
 
     Private Declare Function GetWindowDC Lib "user32.dll" (ByVal hWnd As IntPtr) As IntPtr
+    Private Declare Function ReleaseDC Lib "user32.dll" (ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
 
     ''' <summary>
     ''' These are the Win32 values of WM_LBUTTONDOWN (0x0201) and WM_PAINT (0x000F).
@@ -44,7 +45,8 @@ Public Class ThemeComboBox
         MyBase.WndProc(m)
         If (m.Msg = WindowsMessage.WM_PAINT) Then
             ' GetWindowDC covers the whole window, including the non-client area.
-            Dim g As Graphics = graphics.FromHdc(GetWindowDC(Handle))
+            Dim hdc As IntPtr = GetWindowDC(Handle)
+            Dim g As Graphics = graphics.FromHdc(hdc)
             Dim calculatedState As ControlState
             If (Enabled) Then
                 calculatedState = myState
@@ -69,6 +71,7 @@ Public Class ThemeComboBox
             state, g, rectDropdownButton, Nothing, False)
 
             g.Dispose()
+            ReleaseDC(Handle, hdc)
         End If
     End Sub
 
@@ -116,9 +119,11 @@ Public Class ThemeComboBox
 
         g.Clip = invalidRegion
         g.DrawImage(backBitmap, 0, 0, Width, Height)
-        ' An empty Region is infinite, so this removes the clip.
-        g.Clip = New Region
-
+        ' This removes the clip.
+        g.ResetClip()
+        invalidRegion.Dispose()
+        bitmapGraphics.Dispose()
+        backBitmap.Dispose()
     End Sub
 
     Protected ReadOnly Property DropDownButtonBounds() As Rectangle

@@ -616,7 +616,9 @@ Public Class ThemeControlPaint
             If Disable Then
                 ControlPaint.DrawStringDisabled(g, text, font, forecolor, New RectangleF(bounds.Left, bounds.Top, bounds.Width, bounds.Height), stringFormat)
             Else
-                g.DrawString(text, font, New SolidBrush(forecolor), New RectangleF(bounds.Left, bounds.Top, bounds.Width, bounds.Height), stringFormat)
+                Using brush As New SolidBrush(forecolor)
+                    g.DrawString(text, font, brush, New RectangleF(bounds.Left, bounds.Top, bounds.Width, bounds.Height), stringFormat)
+                End Using
             End If
         End If
     End Sub
@@ -873,7 +875,7 @@ Public Class ThemeControlPaint
         Select Case state
             Case RadioButtonState.UnCheckedPressed, RadioButtonState.CheckedPressed
                 bstate = System.Windows.Forms.ButtonState.Pushed
-            Case RadioButtonState.UnCheckedDisabled
+            Case RadioButtonState.UnCheckedDisabled, RadioButtonState.CheckedDisabled
                 bstate = System.Windows.Forms.ButtonState.Inactive
             Case Else
                 bstate = System.Windows.Forms.ButtonState.Normal
@@ -989,7 +991,7 @@ Public Class ThemeControlPaint
         Select Case state
             Case CheckBoxState.UnCheckedPressed, CheckBoxState.CheckedPressed, CheckBoxState.MixedPressed
                 bstate = System.Windows.Forms.ButtonState.Pushed
-            Case CheckBoxState.UnCheckedDisabled, CheckBoxState.MixedDisabled
+            Case CheckBoxState.UnCheckedDisabled, CheckBoxState.CheckedDisabled, CheckBoxState.MixedDisabled
                 bstate = System.Windows.Forms.ButtonState.Inactive
             Case Else
                 bstate = System.Windows.Forms.ButtonState.Normal
@@ -1095,7 +1097,9 @@ Public Class ThemeControlPaint
             If colBackColor.Equals(Color.Transparent) Then
                 blnSuccess = Me.DrawThemeParentBackground(targetcontrol.Handle, g, rcTextBackground)
             Else
-                g.FillRectangle(New SolidBrush(targetcontrol.BackColor), rcTextBackground)
+                Using brush As New SolidBrush(targetcontrol.BackColor)
+                    g.FillRectangle(brush, rcTextBackground)
+                End Using
             End If
             '' DrawText
             If blnSuccess AndAlso text IsNot Nothing AndAlso Not text.Equals("") AndAlso font IsNot Nothing Then
@@ -1149,9 +1153,9 @@ Public Class ThemeControlPaint
         ' Draw outer rectangle
         border.Offset(1, 1)
         ' A light line offset by one pixel under the dark line gives the etched edge.
-        g.DrawRectangle(New Pen(SystemColors.ControlLightLight), border)
+        g.DrawRectangle(SystemPens.ControlLightLight, border)
         border.Offset(-1, -1)
-        g.DrawRectangle(New Pen(SystemColors.ControlDark), border)
+        g.DrawRectangle(SystemPens.ControlDark, border)
         ' Draw text in requested color
         g.Clip = New Region(textback)
         ' The clip stays on the unshifted strip, so the last 2 pixels of the shifted text area
@@ -1170,10 +1174,10 @@ Public Class ThemeControlPaint
         If state = GroupBoxState.Disabled Then
             ' A disabled caption gets a light copy one pixel down and right beneath the gray
             ' text, giving an engraved look.
-            g.DrawString(text, Font, New SolidBrush(SystemColors.ControlLightLight), _
+            g.DrawString(text, Font, SystemBrushes.ControlLightLight, _
                    New RectangleF(textback.X + 1, textback.Y + 1, textback.Width, textback.Height), format)
         End If
-        g.DrawString(text, Font, New SolidBrush(TextForeColor), _
+        g.DrawString(text, Font, SystemBrushes.FromSystemColor(TextForeColor), _
                New RectangleF(textback.X, textback.Y, textback.Width, textback.Height), format)
         ' Return clipping region to previous region
         g.Clip = origionalClipRegion

@@ -84,7 +84,7 @@ Public Class ThemeLabel
             ' Image wins over ImageList; ImageIndex is read only when no Image is set.
             If Not Me.Image Is Nothing Then
                 img = Me.Image
-            ElseIf Not Me.ImageList Is Nothing Then
+            ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 img = Me.ImageList.Images(Me.ImageIndex)
             End If
             '画像

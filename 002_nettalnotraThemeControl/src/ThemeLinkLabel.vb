@@ -67,7 +67,7 @@ Public Class ThemeLinkLabel
             ' Image wins over ImageList, as in the other controls.
             If Not Me.Image Is Nothing Then
                 img = Me.Image
-            ElseIf Not Me.ImageList Is Nothing Then
+            ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 img = Me.ImageList.Images(Me.ImageIndex)
             End If
             '画像

@@ -225,7 +225,7 @@ Public Class ThemeRadioButton
             Dim ControlImage As Bitmap = Nothing
             If Not Me.Image Is Nothing Then
                 ControlImage = Me.Image
-            ElseIf Not Me.ImageList Is Nothing Then
+            ElseIf Not Me.ImageList Is Nothing AndAlso Me.ImageIndex >= 0 Then
                 ControlImage = Me.ImageList.Images(Me.ImageIndex)
             End If
 

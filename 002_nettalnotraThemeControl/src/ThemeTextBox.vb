@@ -68,7 +68,11 @@ Public Class ThemeTextBox
                 ' GetWindowDC covers the whole window, border included, with its origin at the
                 ' window's top-left corner. The sizes below therefore use the full Width and
                 ' Height.
-                DrawEditFrame(System.Drawing.Graphics.FromHdc(GetWindowDC(Me.Handle)))
+                Dim hdc As IntPtr = GetWindowDC(Me.Handle)
+                Dim g As Graphics = System.Drawing.Graphics.FromHdc(hdc)
+                DrawEditFrame(g)
+                g.Dispose()
+                ReleaseDC(Me.Handle, hdc)
             End If
         End If
     End Sub
@@ -108,7 +112,10 @@ Public Class ThemeTextBox
         g.Clip = myRegion
         g.DrawImage(bmpTmp, 0, 0, Me.Width, Me.Height)
         ' Clears the clip to an unbounded region.
-        g.Clip = New Region
+        g.ResetClip()
+        myRegion.Dispose()
+        g2.Dispose()
+        bmpTmp.Dispose()
     End Sub
 #End Region
 
@@ -117,6 +124,12 @@ Public Class ThemeTextBox
     ''' ウィンドウ全体の描画に使用できます.
     ''' </summary>
     <DllImport("user32.dll", EntryPoint:="GetWindowDC")> Private Shared Function GetWindowDC(ByVal hWnd As IntPtr) As IntPtr
+    End Function
+
+    ''' <summary>
+    ''' GetWindowDC で得たデバイスコンテキストを解放します.
+    ''' </summary>
+    <DllImport("user32.dll", EntryPoint:="ReleaseDC")> Private Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
     End Function
 
 End Class

@@ -583,7 +583,7 @@ Imports System.Runtime.InteropServices
     '!-- NMHDR --!>
     Protected Structure NMHDR
         Dim hwndFrom As IntPtr
-        Dim idFrom As Integer
+        Dim idFrom As IntPtr
         Dim code As Integer
     End Structure
 
@@ -594,9 +594,9 @@ Imports System.Runtime.InteropServices
     Protected Structure NMCUSTOMDRAW
         Dim hdr As NMHDR
         Dim dwDrawStage As Integer
-        Dim hdc As Integer
+        Dim hdc As IntPtr
         Dim rc As RECT
-        Dim dwItemSpec As UInteger
+        Dim dwItemSpec As UIntPtr
         Dim uItemState As UInteger
         Dim lItemParam As IntPtr
     End Structure
@@ -606,9 +606,9 @@ Imports System.Runtime.InteropServices
     ''' </summary>
     Protected Structure NMTBCUSTOMDRAW
         Dim nmcd As NMCUSTOMDRAW
-        Dim hbrMonoDither As Integer
-        Dim hbrLines As Integer
-        Dim hpenLines As Integer
+        Dim hbrMonoDither As IntPtr
+        Dim hbrLines As IntPtr
+        Dim hpenLines As IntPtr
         Dim clrText As Integer
         Dim clrMark As Integer
         Dim clrTextHighlight As Integer

@@ -96,16 +96,16 @@ Public Class ThemeTrackBar
 
     Protected Structure NMHDR
         Public hwndFrom As IntPtr
-        Public idFrom As Integer
+        Public idFrom As IntPtr
         Public code As Integer
     End Structure
 
     Protected Structure NMCUSTOMDRAW
         Public hdr As NMHDR
         Public dwDrawStage As Integer
-        Public hdc As Integer
+        Public hdc As IntPtr
         Public rc As RECT
-        Public dwItemSpec As UInteger
+        Public dwItemSpec As UIntPtr
         Public uItemState As UInteger
         Public lItemParam As IntPtr
     End Structure
@@ -203,7 +203,7 @@ Public Class ThemeTrackBar
                     ' RECT holds edges and Rectangle holds a size. For example, left 10 and
                     ' right 30 give a width of 20.
                     rect.Size = New Size(CInt(nmcd.rc.right - nmcd.rc.left), CInt(nmcd.rc.bottom - nmcd.rc.top))
-                    If nmcd.dwItemSpec.Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_CHANNEL)) = True Then
+                    If nmcd.dwItemSpec.ToUInt32().Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_CHANNEL)) = True Then
                         Dim partsStyle As ThemeXP.UxThemeTRACKBARParts = ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
                         If Me.Orientation <> Windows.Forms.Orientation.Horizontal Then
                             partsStyle = ThemeXP.UxThemeTRACKBARParts.TKP_TRACKVERT
@@ -212,7 +212,7 @@ Public Class ThemeTrackBar
                                                     partsStyle, ThemeXP.UxThemeTHUMBStates.TUS_NORMAL, g, rect, New Rectangle)
                         Erase_Item = True
 
-                    ElseIf nmcd.dwItemSpec.Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_THUMB)) = True Then
+                    ElseIf nmcd.dwItemSpec.ToUInt32().Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_THUMB)) = True Then
                         Dim partsStyle As ThemeXP.UxThemeTRACKBARParts = getThumbPartsStyle()
                         Dim styleState As ThemeXP.UxThemeTHUMBStates = ThemeXP.UxThemeTHUMBStates.TUS_NORMAL
                         'つまみ描画
@@ -241,7 +241,7 @@ Public Class ThemeTrackBar
                         ' when nothing has changed.
                         stateLast = styleState
                         Erase_Item = True
-                    ElseIf nmcd.dwItemSpec.Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_TICS)) = True Then
+                    ElseIf nmcd.dwItemSpec.ToUInt32().Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_TICS)) = True Then
                     End If
 
                 Catch ex As Exception
