@@ -224,10 +224,6 @@ Namespace mshtml
             myDocument.OnChanged()
         End Sub
 
-        Public Function getBookmark() As String
-            Return intStart & "," & intEnd
-        End Function
-
         ''' <summary>
         ''' "BackColor" marks the range with that colour; a transparent one (#00FFFFFF) takes the
         ''' marks on the range away.

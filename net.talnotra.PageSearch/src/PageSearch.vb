@@ -29,8 +29,8 @@ Public Class PageSearch
     Dim WithEvents myThemePaint As ThemeControlPaint = New ThemeControlPaint
     Protected threadID As Integer
 
-    <DllImport("user32.dll", EntryPoint:="SendMassage")> _
-    Public Shared Function SendMassage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As UInteger, ByVal lParam As UInteger) As Integer
+    <DllImport("user32.dll", EntryPoint:="SendMessage")> _
+    Public Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal Msg As UInteger, ByVal wParam As UInteger, ByVal lParam As UInteger) As Integer
     End Function
 
     Public Sub New()
@@ -44,8 +44,7 @@ Public Class PageSearch
     Public Function GetClassID(ByRef pClassID As Guid) As Integer Implements IPersist.GetClassID
         ' The ID is read from the GuidAttribute so it always equals the class GUID.
         Dim attr As Attribute = Attribute.GetCustomAttribute(GetType(PageSearch), GetType(GuidAttribute))
-        Dim guidClass As Guid = New Guid(CType(attr, GuidAttribute).Value)
-        pClassID = guidClass
+        pClassID = New Guid(CType(attr, GuidAttribute).Value)
         Return 0
     End Function
     ''' <summary>
@@ -99,9 +98,8 @@ Public Class PageSearch
         Const S_OK As Integer = 0
         Const S_FALSE As Integer = 1
         ' Returning S_OK marks the key as handled by the band. S_FALSE leaves it to the browser.
-        Dim message As Integer = Convert.ToInt32(msg.message)
-        Dim VKCode As Integer = Convert.ToInt32(msg.wParam)
-        Select Case message
+        Dim VKCode As Integer = msg.wParam
+        Select Case msg.message
             Case WindowsMessage.WM_KEYDOWN
                 Select Case VKCode
                     Case Keys.Tab, Keys.F6
@@ -271,7 +269,6 @@ Public Class PageSearch
                             ' まだkeywordを見つけていない場合
                             If ((Forward And intFind + 1 = intFindThis) OrElse (Not Forward And intFind - 1 = intFindThis)) Then
                                 lblInfo.Text = CStr(intFind)
-                                Dim strTemp As String = sr.getBookmark()
                                 intFind = intFindThis
                                 blnFindThis = True
                                 sr.select()
