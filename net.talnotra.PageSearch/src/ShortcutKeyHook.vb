@@ -66,15 +66,12 @@ Public Class ShortcutKeyHook
 
 
     End Sub
-    Protected Overrides Function hookCallBack(ByVal ncode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    Protected Overrides Function HookCallBack(ByVal ncode As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
-        Dim enabledValue As Boolean = True
-
-        ' 70 is the virtual-key code for F (Keys.F).
-        If (wParam = 70) Then
-            If (OptionModule.optControlF.Value = enabledValue AndAlso Control.ModifierKeys = Keys.Control) OrElse _
-                ((Control.ModifierKeys = (Keys.Control Or Keys.Shift) AndAlso Not Control.ModifierKeys = Keys.Control) And Not Control.ModifierKeys = Keys.Shift) Then
-                If (lParam And Not 0) <> 0 Then
+        If (wParam = Keys.F) Then
+            If (OptionModule.optControlF.Value AndAlso Control.ModifierKeys = Keys.Control) OrElse _
+                Control.ModifierKeys = (Keys.Control Or Keys.Shift) Then
+                If lParam <> 0 Then
                     ' Each matching key press calls the hook twice, so the bar toggles on the
                     ' first call and the second only resets the flag.
                     If Not blnDouble Then
