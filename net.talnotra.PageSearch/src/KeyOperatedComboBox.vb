@@ -198,7 +198,7 @@ Public Class KeyOperatedComboBox
 		Me.SelectionStart = pos
 		Me.SelectionLength = len
 
-		Me.MoveCharet(intCaret, pos, len)
+		Me.MoveCaret(intCaret, pos, len)
 
 	End Sub
 
@@ -228,7 +228,7 @@ Public Class KeyOperatedComboBox
 		Me.SelectionStart = pos
 		Me.SelectionLength = len
 
-		Me.MoveCharet(intCaret, pos, len)
+		Me.MoveCaret(intCaret, pos, len)
 
 	End Sub
 
@@ -370,7 +370,7 @@ Public Class KeyOperatedComboBox
 		Me.SelectionStart = pos
 		Me.SelectionLength = len
 
-		Me.MoveCharet(intCaret, pos, len)
+		Me.MoveCaret(intCaret, pos, len)
 
 	End Sub
 
@@ -467,7 +467,7 @@ Public Class KeyOperatedComboBox
 		Me.SelectionStart = pos
 		Me.SelectionLength = len
 
-		Me.MoveCharet(intCaret, pos, len)
+		Me.MoveCaret(intCaret, pos, len)
 
 	End Sub
 
@@ -532,11 +532,11 @@ Public Class KeyOperatedComboBox
 	''' Setting the selection leaves the caret at its end; when the caret belongs at the start,
 	''' it is placed there by hand.
 	''' </summary>
-	Private Sub MoveCharet(ByVal CharetIndex As Integer, ByVal StartIndex As Integer, ByVal Length As Integer)
+	Private Sub MoveCaret(ByVal CaretIndex As Integer, ByVal StartIndex As Integer, ByVal Length As Integer)
 
 		Dim intResult As Integer
 		Try
-			If StartIndex = CharetIndex AndAlso Length > 0 Then
+			If StartIndex = CaretIndex AndAlso Length > 0 Then
 
 				Dim point As Point
 
