@@ -21,11 +21,11 @@ Public Class ThemeButton
           Or ControlStyles.UserPaint, True)
     End Sub
     ''' <summary>
-    ''' ButtonがOwner Destenが使われている所で、渡された値をFlatStyle.Strandardに切り替える
+    ''' ButtonがOwner Destenが使われている所で、渡された値をFlatStyle.Standardに切り替える
     ''' </summary>
-    ''' <value>スタイルは常にFlatStyle.Strandardを返します</value>
-    ''' <returns>スタイル=FlatStyle.Strandard</returns>
-    ''' <remarks>値をセットしてもFlatStyle.Strandardになります</remarks>
+    ''' <value>スタイルは常にFlatStyle.Standardを返します</value>
+    ''' <returns>スタイル=FlatStyle.Standard</returns>
+    ''' <remarks>値をセットしてもFlatStyle.Standardになります</remarks>
     Public Shadows Property FlatStyle() As System.Windows.Forms.FlatStyle
         Get
             Return MyBase.FlatStyle
@@ -102,7 +102,7 @@ Public Class ThemeButton
                 If myThemePaint.ThemeSupported Then Invalidate()
             End If
         Else
-            If (myState = myState.Pressed) Then
+            If (myState = ControlState.Pressed) Then
                 blnCanClick = False
                 myState = ControlState.Hot
                 If myThemePaint.ThemeSupported Then Invalidate()

@@ -91,8 +91,7 @@ Public Class ThemeCheckBox
             Return
         End If
 
-        ' VB names are case-insensitive, so this calls the OnPaintBackground override below.
-        onpaintbackground(pevent)
+        OnPaintBackground(pevent)
 
         Dim blnChecked As Boolean = False
         If Checked Then

@@ -46,7 +46,7 @@ Public Class ThemeComboBox
         If (m.Msg = WindowsMessage.WM_PAINT) Then
             ' GetWindowDC covers the whole window, including the non-client area.
             Dim hdc As IntPtr = GetWindowDC(Handle)
-            Dim g As Graphics = graphics.FromHdc(hdc)
+            Dim g As Graphics = Graphics.FromHdc(hdc)
             Dim calculatedState As ControlState
             If (Enabled) Then
                 calculatedState = myState
@@ -66,7 +66,7 @@ Public Class ThemeComboBox
                 Case ControlState.Pressed
                     state = ThemeXP.UxThemeComboBoxStates.CBXS_PRESSED
             End Select
-            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.COMBOBOX, _
+            myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, _
             ThemeXP.UxCPDROPDOWNBUTTONStates.CP_DROPDOWNBUTTONRIGHT, _
             state, g, rectDropdownButton, Nothing, False)
 
@@ -102,7 +102,7 @@ Public Class ThemeComboBox
         End Select
 
 
-        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.COMBOBOX, _
+        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.ComboBox, _
          ThemeXP.UxCPBORDERStates.CP_BORDERNOSCROLL, state, bitmapGraphics, New Rectangle(0, 0, Width, Height), Nothing, False)
 
         ' For Width 120 and Height 21 the strips are rows 0–1 and 19–20, and columns 0–1 and

@@ -159,7 +159,7 @@ Public Class ThemeControlPaint
     Protected colThemeHandle As New Hashtable
 
     ''' <summary>
-    ''' Theme Supperted
+    ''' Theme Supported
     ''' </summary>
     Private blnThemeSupported As Boolean
 
@@ -322,8 +322,7 @@ Public Class ThemeControlPaint
         ' sees the new ThemeSupported value and reopens handles for the new theme on its next
         ' draw.
         MyBase.WndProc(m)
-        If m.Msg = &H31A Then
-            '' ThemeChanged message
+        If m.Msg = ThemeXP.WM_THEMECHANGED Then
             '' Release 
             ReleaseAllThemeHandle()
             InitializeThemeSupported()
@@ -483,7 +482,7 @@ Public Class ThemeControlPaint
                 hr = ThemeXP.GetThemePartSize(themeh.Handle, hdc, parts, state, _
                             New ThemeXP.RECT, ThemeXP.THEMESIZE.TS_TRUE, psz)
                 If hr = 0 Then
-                    partsSize = New Size(CType(psz.Width, Integer), CType(psz.Height, Integer))
+                    partsSize = New Size(psz.Width, psz.Height)
                 Else
                     blnSuccess = False
                 End If
@@ -519,7 +518,7 @@ Public Class ThemeControlPaint
         ' The alignment bits are combined with the same two fixed bits that every text call in
         ' this class adds. For example, MiddleRight gives &H4 Or &H2 = &H6, and the final
         ' value is &H40026.
-        Dim drawTextFlags As Integer = ContentAlignmentToDrawTextFlags(textAlign) Or &H20 Or &H40000
+        Dim drawTextFlags As Integer = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
         Return Me.DrawThemeText(GetThemeHandle(partsclass), parts, state, g, bounds, text, font, drawTextFlags)
     End Function
 
@@ -653,19 +652,19 @@ Public Class ThemeControlPaint
         Dim drawTextFlags As Integer = 0
         Select Case textAlign
             Case ContentAlignment.TopLeft, ContentAlignment.TopCenter, ContentAlignment.TopRight
-                drawTextFlags = drawTextFlags Or &H0
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_TOP
             Case ContentAlignment.MiddleLeft, ContentAlignment.MiddleCenter, ContentAlignment.MiddleRight
-                drawTextFlags = drawTextFlags Or &H4
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_VCENTER
             Case ContentAlignment.BottomLeft, ContentAlignment.BottomCenter, ContentAlignment.BottomRight
-                drawTextFlags = drawTextFlags Or &H8
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_BOTTOM
         End Select
         Select Case textAlign
             Case ContentAlignment.TopLeft, ContentAlignment.MiddleLeft, ContentAlignment.BottomLeft
-                drawTextFlags = drawTextFlags Or &H0
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_LEFT
             Case ContentAlignment.TopCenter, ContentAlignment.MiddleCenter, ContentAlignment.BottomCenter
-                drawTextFlags = drawTextFlags Or &H1
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_CENTER
             Case ContentAlignment.TopRight, ContentAlignment.MiddleRight, ContentAlignment.BottomRight
-                drawTextFlags = drawTextFlags Or &H2
+                drawTextFlags = drawTextFlags Or ThemeXP.DrawTextFlags.DT_RIGHT
         End Select
         Return drawTextFlags
     End Function
@@ -714,7 +713,7 @@ Public Class ThemeControlPaint
             ' Part 1 is drawn with checkContentsBounds True, so backgroundBounds receives the
             ' theme's content rectangle inside the button edge. Image, text and focus
             ' rectangle are all placed in it rather than in bounds.
-            blnSuccess = DrawThemeParts(themeh, 1, state, g, bounds, backgroundBounds, True)
+            blnSuccess = DrawThemeParts(themeh, ThemeXP.UxThemeButtonParts.BP_PUSHBUTTON, state, g, bounds, backgroundBounds, True)
         End If
         ' Draw Image
         If blnSuccess Then
@@ -722,8 +721,8 @@ Public Class ThemeControlPaint
             ' Draw Text
             If text Is Nothing OrElse text.Equals("") OrElse font Is Nothing Then
             Else
-                Dim drawTextFlags As Integer = ContentAlignmentToDrawTextFlags(textAlign) Or &H20 Or &H40000
-                blnSuccess = DrawThemeText(themeh, 1, state, g, backgroundBounds, _
+                Dim drawTextFlags As Integer = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
+                blnSuccess = DrawThemeText(themeh, ThemeXP.UxThemeButtonParts.BP_PUSHBUTTON, state, g, backgroundBounds, _
                                             text, font, drawTextFlags)
             End If
         End If
@@ -738,7 +737,7 @@ Public Class ThemeControlPaint
             ' Anything already painted on g before the failure stays there and is painted over
             ' by the classic path. Calling this directly while ThemeSupported is False always
             ' throws.
-            Throw New Exception("Faild DrawThemeButton")
+            Throw New Exception("Failed DrawThemeButton")
         End If
     End Sub
 
@@ -824,13 +823,13 @@ Public Class ThemeControlPaint
         If ThemeSupported Then
             ' Part 2 is sized first so the glyph is drawn only as wide as the theme's true
             ' width, using the full height of bounds.
-            blnSuccess = GetThemePartsTrueSize(themeh, 2, _
+            blnSuccess = GetThemePartsTrueSize(themeh, ThemeXP.UxThemeButtonParts.BP_RADIOBUTTON, _
                                                 state, g, displaysize)
         End If
         '' Draw Radio Button
         Dim drawTextFlags As Integer
         If blnSuccess Then
-            blnSuccess = DrawThemeParts(themeh, 2, _
+            blnSuccess = DrawThemeParts(themeh, ThemeXP.UxThemeButtonParts.BP_RADIOBUTTON, _
                  state, g, New Rectangle(bounds.Left, bounds.Top, displaysize.Width, bounds.Height), _
                  New Rectangle, False)
         End If
@@ -845,8 +844,8 @@ Public Class ThemeControlPaint
             ' Draw Text
             If text Is Nothing OrElse text.Equals("") OrElse font Is Nothing Then
             Else
-                drawTextFlags = ContentAlignmentToDrawTextFlags(textAlign) Or &H20 Or &H40000
-                blnSuccess = DrawThemeText(themeh, 2, state, g, backgroundBounds, text, font, drawTextFlags)
+                drawTextFlags = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
+                blnSuccess = DrawThemeText(themeh, ThemeXP.UxThemeButtonParts.BP_RADIOBUTTON, state, g, backgroundBounds, text, font, drawTextFlags)
             End If
         End If
         If blnSuccess Then
@@ -858,7 +857,7 @@ Public Class ThemeControlPaint
         Else
             ' Failure is reported by this exception so DrawRadioButton can fall back to
             ' classic drawing.
-            Throw New Exception("Faild DrawThemeRadioButton")
+            Throw New Exception("Failed DrawThemeRadioButton")
         End If
     End Sub
 
@@ -944,13 +943,13 @@ Public Class ThemeControlPaint
         '' GetThemePartsTrueSize
         If ThemeSupported Then
             ' Uses the same layout as the radio button, with part 3.
-            blnSuccess = GetThemePartsTrueSize(themeh, 3, _
+            blnSuccess = GetThemePartsTrueSize(themeh, ThemeXP.UxThemeButtonParts.BP_CHECKBOX, _
                                                 state, g, displaysize)
         End If
         '' Draw CheckBox
         Dim drawTextFlags As Integer
         If blnSuccess Then
-            blnSuccess = DrawThemeParts(themeh, 3, _
+            blnSuccess = DrawThemeParts(themeh, ThemeXP.UxThemeButtonParts.BP_CHECKBOX, _
                  state, g, New Rectangle(bounds.Left, bounds.Top, displaysize.Width, bounds.Height), _
                  New Rectangle, False)
         End If
@@ -963,8 +962,8 @@ Public Class ThemeControlPaint
             ' Draw Text
             If text Is Nothing OrElse text.Equals("") OrElse font Is Nothing Then
             Else
-                drawTextFlags = ContentAlignmentToDrawTextFlags(textAlign) Or &H20 Or &H40000
-                blnSuccess = DrawThemeText(themeh, 3, state, g, backgroundBounds, text, font, drawTextFlags)
+                drawTextFlags = ContentAlignmentToDrawTextFlags(textAlign) Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
+                blnSuccess = DrawThemeText(themeh, ThemeXP.UxThemeButtonParts.BP_CHECKBOX, state, g, backgroundBounds, text, font, drawTextFlags)
             End If
         End If
         If blnSuccess Then
@@ -974,7 +973,7 @@ Public Class ThemeControlPaint
         End If
         If blnSuccess Then
         Else
-            Throw New Exception("Faild DrawThemeCheckBox")
+            Throw New Exception("Failed DrawThemeCheckBox")
         End If
     End Sub
 
@@ -1078,7 +1077,7 @@ Public Class ThemeControlPaint
         backgroundBounds = New Rectangle(bounds.Left, bounds.Top + backheight, _
                     bounds.Width, bounds.Height - backheight)
         If ThemeSupported Then
-            blnSuccess = DrawThemeParts(themeh, 4, state, g, backgroundBounds, _
+            blnSuccess = DrawThemeParts(themeh, ThemeXP.UxThemeButtonParts.BP_GROUPBOX, state, g, backgroundBounds, _
                                         New Rectangle, False)
         End If
         Dim rcTextBackground As Rectangle
@@ -1105,15 +1104,15 @@ Public Class ThemeControlPaint
             If blnSuccess AndAlso text IsNot Nothing AndAlso Not text.Equals("") AndAlso font IsNot Nothing Then
                 ' The text begins 2 pixels inside the erased strip.
                 rcTextBackground.Offset(2, 0)
-                ' &H4 is the value the alignment mapping gives for the middle row, so the
+                ' DT_VCENTER is the value the alignment mapping gives for the middle row, so the
                 ' caption is vertically centred and left aligned.
-                Dim flags As Integer = &H4 Or &H20 Or &H40000
-                blnSuccess = DrawThemeText(themeh, 4, state, g, rcTextBackground, text, font, flags)
+                Dim flags As Integer = ThemeXP.DrawTextFlags.DT_VCENTER Or ThemeXP.DrawTextFlags.DT_SINGLELINE Or ThemeXP.DrawTextFlags.DT_WORD_ELLIPSIS
+                blnSuccess = DrawThemeText(themeh, ThemeXP.UxThemeButtonParts.BP_GROUPBOX, state, g, rcTextBackground, text, font, flags)
             End If
         End If
         If blnSuccess Then
         Else
-            Throw New Exception("Faild DrawThemeGroupBox")
+            Throw New Exception("Failed DrawThemeGroupBox")
         End If
     End Sub
 
@@ -1137,7 +1136,7 @@ Public Class ThemeControlPaint
             textback.Width = bounds.Width - 7
         End If
         ' Set background region to area within margin
-        Dim origionalClipRegion As Region = g.Clip
+        Dim originalClipRegion As Region = g.Clip
         ' The XOR with the caption rectangle removes the area under the caption from the clip,
         ' so the frame lines are not drawn there.
         Dim backClipRegion As New Region(border)
@@ -1174,13 +1173,13 @@ Public Class ThemeControlPaint
         If state = GroupBoxState.Disabled Then
             ' A disabled caption gets a light copy one pixel down and right beneath the gray
             ' text, giving an engraved look.
-            g.DrawString(text, Font, SystemBrushes.ControlLightLight, _
+            g.DrawString(text, font, SystemBrushes.ControlLightLight, _
                    New RectangleF(textback.X + 1, textback.Y + 1, textback.Width, textback.Height), format)
         End If
-        g.DrawString(text, Font, SystemBrushes.FromSystemColor(TextForeColor), _
+        g.DrawString(text, font, SystemBrushes.FromSystemColor(TextForeColor), _
                New RectangleF(textback.X, textback.Y, textback.Width, textback.Height), format)
         ' Return clipping region to previous region
-        g.Clip = origionalClipRegion
+        g.Clip = originalClipRegion
     End Sub
 #End Region
 End Class

@@ -93,7 +93,7 @@ Public Class ThemeListBox
             myState = ThemeXP.UxThemeEDITTEXTStates.ETS_NORMAL
         End If
 
-        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.EDIT, 1, myState, g2, New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle, False)
+        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Edit, ThemeXP.UxThemeEDITParts.EP_EDITTEXT, myState, g2, New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle, False)
 
         ' Only a ring 2 pixels wide plus a 19-pixel strip at the right edge is copied. For a
         ' 120×80 control the bottom strip is (0, 78, 120, 2) and the right strip is (101, 1, 19,

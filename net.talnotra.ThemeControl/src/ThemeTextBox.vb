@@ -96,7 +96,7 @@ Public Class ThemeTextBox
             myState = ThemeXP.UxThemeEDITTEXTStates.ETS_NORMAL
         End If
 
-        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.EDIT, 1, myState, g2, New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle, False)
+        myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Edit, ThemeXP.UxThemeEDITParts.EP_EDITTEXT, myState, g2, New Rectangle(0, 0, Me.Width, Me.Height), New Rectangle, False)
 
         ' Only a 2-pixel ring at the edges and a 19-pixel strip on the right are copied from the
         ' bitmap. For a 100×24 box the bottom strip is (0, 22, 100, 2) and the right strip is (81,

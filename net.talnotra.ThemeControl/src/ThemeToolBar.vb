@@ -144,7 +144,7 @@ Imports System.Runtime.InteropServices
                         ' and the toolbar draws that item itself. If two buttons share a
                         ' rectangle, the first in Buttons wins.
                         If ttb.Rectangle.Equals(r) Then
-                            tb = CType(ttb, ToolBarButton)
+                            tb = ttb
                             Exit For
                         End If
                     Next
@@ -169,7 +169,7 @@ Imports System.Runtime.InteropServices
 
                     'アイテムの状態を読み込む
                     'Win32APIから取得した仮想数値を変換
-                    Dim itemState As CustomDrawItemState = CType(System.Convert.ToInt32(ntcd.nmcd.uItemState), CustomDrawItemState)
+                    Dim itemState As CustomDrawItemState = CType(ntcd.nmcd.uItemState, CustomDrawItemState)
                     ' The cases compare whole state values, not single bits. HOT, CHECKED and
                     ' CHECKED Or HOT match only exactly, so for example HOT Or FOCUS (&H50) falls
                     ' to Case Else.
@@ -180,20 +180,20 @@ Imports System.Runtime.InteropServices
                                 ' buttons, not on the notification. It is used only when the left
                                 ' button alone is down over rDropDown.
                                 If rDropDown.Contains(Me.PointToClient(System.Windows.Forms.Control.MousePosition)) And
-                                    CType(System.Windows.Forms.Control.MouseButtons, Integer) = System.Windows.Forms.MouseButtons.Left Then
+                                    System.Windows.Forms.Control.MouseButtons = System.Windows.Forms.MouseButtons.Left Then
                                     With myThemePaint
                                         ' Drop-down buttons are drawn in two calls, one over r and
                                         ' one over rDropDown. Plain buttons are drawn once over
                                         ' the whole r.
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            3,
-                                            2,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_HOT,
                                             g, r, New Rectangle, False)
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            4,
-                                            3,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                            ThemeXP.UxThemeToolBarStates.TS_PRESSED,
                                             g, rDropDown, New Rectangle, False)
                                     End With
                                 Else
@@ -201,13 +201,13 @@ Imports System.Runtime.InteropServices
                                     With myThemePaint
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            3,
-                                            2,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_HOT,
                                             g, r, New Rectangle, False)
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            4,
-                                            2,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                            ThemeXP.UxThemeToolBarStates.TS_HOT,
                                             g, rDropDown, New Rectangle, False)
                                     End With
                                 End If
@@ -215,8 +215,8 @@ Imports System.Runtime.InteropServices
                                 With myThemePaint
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        1,
-                                        2,
+                                        ThemeXP.UxThemeToolBarParts.TP_BUTTON,
+                                        ThemeXP.UxThemeToolBarStates.TS_HOT,
                                         g, r, New Rectangle, False)
                                 End With
                             End If
@@ -226,21 +226,21 @@ Imports System.Runtime.InteropServices
                                 With myThemePaint
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        3,
-                                        5,
+                                        ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                        ThemeXP.UxThemeToolBarStates.TS_CHECKED,
                                         g, r, New Rectangle, False)
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        4,
-                                        5,
+                                        ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                        ThemeXP.UxThemeToolBarStates.TS_CHECKED,
                                         g, rDropDown, New Rectangle, False)
                                 End With
                             Else
                                 With myThemePaint
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        1,
-                                        5,
+                                        ThemeXP.UxThemeToolBarParts.TP_BUTTON,
+                                        ThemeXP.UxThemeToolBarStates.TS_CHECKED,
                                         g, r, New Rectangle, False)
                                 End With
                             End If
@@ -253,21 +253,21 @@ Imports System.Runtime.InteropServices
                                 With myThemePaint
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        3,
-                                        6,
+                                        ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                        ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED,
                                         g, r, New Rectangle, False)
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        4,
-                                        6,
+                                        ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                        ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED,
                                         g, rDropDown, New Rectangle, False)
                                 End With
                             Else
                                 With myThemePaint
                                     .DrawThemeParts(
                                         ThemeControlPaint.ThemePartsClass.Toolbar,
-                                        1,
-                                        6,
+                                        ThemeXP.UxThemeToolBarParts.TP_BUTTON,
+                                        ThemeXP.UxThemeToolBarStates.TS_HOTCHECKED,
                                         g, r, New Rectangle, False)
                                 End With
                             End If
@@ -280,21 +280,21 @@ Imports System.Runtime.InteropServices
                                     With myThemePaint
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            3,
-                                            3,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_PRESSED,
                                             g, r, New Rectangle, False)
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            4,
-                                            3,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                            ThemeXP.UxThemeToolBarStates.TS_PRESSED,
                                             g, rDropDown, New Rectangle, False)
                                     End With
                                 Else
                                     With myThemePaint
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            1,
-                                            3,
+                                            ThemeXP.UxThemeToolBarParts.TP_BUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_PRESSED,
                                             g, r, New Rectangle, False)
                                     End With
                                 End If
@@ -305,21 +305,21 @@ Imports System.Runtime.InteropServices
                                     With myThemePaint
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            3,
-                                            1,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_NORMAL,
                                             g, r, New Rectangle, False)
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            4,
-                                            1,
+                                            ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTONDROPDOWN,
+                                            ThemeXP.UxThemeToolBarStates.TS_NORMAL,
                                             g, rDropDown, New Rectangle, False)
                                     End With
                                 Else
                                     With myThemePaint
                                         .DrawThemeParts(
                                             ThemeControlPaint.ThemePartsClass.Toolbar,
-                                            1,
-                                            1,
+                                            ThemeXP.UxThemeToolBarParts.TP_BUTTON,
+                                            ThemeXP.UxThemeToolBarStates.TS_NORMAL,
                                             g, r, New Rectangle, False)
                                     End With
                                 End If
@@ -414,7 +414,7 @@ Imports System.Runtime.InteropServices
                         End If
 
                         myThemePaint.DrawThemeText(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                   3, _
+                                                   ThemeXP.UxThemeToolBarParts.TP_SPLITBUTTON, _
                                                    TextState, _
                                                    g, rText, tb.Text, Me.Font, TextAlignment)
                     End If
@@ -439,8 +439,8 @@ Imports System.Runtime.InteropServices
                             Dim rS As Rectangle = b.Rectangle
                             myThemePaint.DrawThemeParentBackground(Me.Handle, g, rS)
                             myThemePaint.DrawThemeParts(ThemeControlPaint.ThemePartsClass.Toolbar, _
-                                                        5, _
-                                                        1, g, rS, New Rectangle, False)
+                                                        ThemeXP.UxThemeToolBarParts.TP_SEPARATOR, _
+                                                        ThemeXP.UxThemeToolBarStates.TS_NORMAL, g, rS, New Rectangle, False)
                         End If
                     Next
                 Catch ex As Exception

@@ -197,12 +197,12 @@ Public Class ThemeTrackBar
                 Dim Erase_Item As Boolean = False
                 Dim g As Graphics = Nothing
                 Try
-                    g = Graphics.FromHdc(CType(nmcd.hdc, IntPtr))
+                    g = Graphics.FromHdc(nmcd.hdc)
                     Dim rect As New Rectangle
                     rect.Location = New System.Drawing.Point(nmcd.rc.left, nmcd.rc.top)
                     ' RECT holds edges and Rectangle holds a size. For example, left 10 and
                     ' right 30 give a width of 20.
-                    rect.Size = New Size(CInt(nmcd.rc.right - nmcd.rc.left), CInt(nmcd.rc.bottom - nmcd.rc.top))
+                    rect.Size = New Size(nmcd.rc.right - nmcd.rc.left, nmcd.rc.bottom - nmcd.rc.top)
                     If nmcd.dwItemSpec.ToUInt32().Equals(Convert.ToUInt32(TrackBarCustomDraw.TBCD_CHANNEL)) = True Then
                         Dim partsStyle As ThemeXP.UxThemeTRACKBARParts = ThemeXP.UxThemeTRACKBARParts.TKP_TRACK
                         If Me.Orientation <> Windows.Forms.Orientation.Horizontal Then

@@ -839,7 +839,7 @@ Public NotInheritable Class ThemeXP
     '/ <summary>
     '/ "Tab" class Parts
     '/ </summary>
-    Public Enum UsxThemeTABParts
+    Public Enum UxThemeTABParts
         TABP_TABITEM = 1
         TABP_TABITEMLEFTEDGE = 2
         TABP_TABITEMRIGHTEDGE = 3
